@@ -25,14 +25,14 @@ Module Module1
 
             usuarios.LocalizarUsuario(1, local.DadosUsuario)
 
-            Dim cmdRows = consultas.RetornaTabela("SELECT ID FROM equipamentos_modelos WHERE MARCA = 'Comet' AND MODELO = 'F10/F20'", 0, False)
-            If cmdRows.Rows.Count <> 0 Then
-                modelo.ID = CInt(cmdRows.Rows(0).Item(0))
+            Dim tabela = consultas.RetornaTabela("SELECT ID FROM equipamentos_modelos WHERE MARCA = 'Comet' AND MODELO = 'F10/F20'", 0, False)
+            If tabela.Rows.Count <> 0 Then
+                modelo.ID = CInt(tabela.Rows(0).Item(0))
                 ' Loading the stored record first keeps any field not assigned below at its saved
                 ' value on update.
                 equipamentosModelos.LocalizarModelo(modelo.ID, modelo)
             End If
-            cmdRows.Dispose()
+            tabela.Dispose()
 
             modelo.Marca = "Comet"
             modelo.Modelo = "F10/F20"
